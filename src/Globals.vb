@@ -7,6 +7,8 @@ Partial Friend NotInheritable Class Globals
     ''' </summary>
     Private Shared _factory As Microsoft.Office.Tools.Outlook.Factory
 
+    Private Shared _MailSeparator As MailSeparator
+
     Private Shared _ThisRibbonCollection As ThisRibbonCollection
 
     Private Shared _ThisFormRegionCollection As ThisFormRegionCollection

@@ -137,6 +137,39 @@ Partial Public NotInheritable Class MailSeparator
     Private WithEvents Explorer As Outlook.Explorer = Nothing
     Private selectedItems As New ArrayList()
 
+    ' Endings of files that already are archives, as Right(FileName, 3) gives them: with the option "rar" such
+    ' attachments are not packed again.
+    Friend Const F8 As String = "rar"
+    Friend Const F9 As String = "zip"
+    Friend Const F10 As String = ".7z"
+    Friend Const F11 As String = ".gz"
+    Friend Const F12 As String = "bz2"
+    Friend Const F13 As String = ".xz"
+    Friend Const F14 As String = "tar"
+    Friend Const F15 As String = "cab"
+    Friend Const F16 As String = "arj"
+    Friend Const F17 As String = "lzh"
+
+    ' The licence: the key stored in HKCU\SOFTWARE\7-Zip\FM, value Color, when SecurityManager accepts it, else 0.
+    Friend Shared RU As Long
+
+    Private Sub MailSeparator_Startup() Handles Me.Startup
+        AddHandler Application.ItemSend, AddressOf Application_ItemSend1
+        AddHandler Application.ItemSend, AddressOf Application_ItemSend2
+        AddHandler Application.ItemSend, AddressOf Application_ItemSend3
+        AddHandler Application.ItemSend, AddressOf Application_ItemSend4
+        AddHandler Application.ItemSend, AddressOf Application_ItemSend5
+        AddHandler Application.ItemSend, AddressOf Application_ItemSend6
+        Explorer = Application.ActiveExplorer()
+        AddHandler Explorer.SelectionChange, AddressOf explorer_SelectionChange
+        Try
+            Dim key As Long = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\FM", "Color", 0)
+            If New SecurityManager().CheckKey(key) Then RU = key
+        Catch ex As Exception
+            ' CheckKey overflows when the serial is 0: no licence then either.
+        End Try
+    End Sub
+
     Public Shared Sub Button1_Click()
         Try
             Dim F As String
@@ -185,7 +218,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & "" & ""
+                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                                 psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
@@ -254,7 +287,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & "" & ""
+                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                                 psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
@@ -350,7 +383,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName
+                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                                 psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
@@ -418,7 +451,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & "" & ""
+                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                                 psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
@@ -499,7 +532,7 @@ Partial Public NotInheritable Class MailSeparator
     End Sub
 
     Public Shared Sub Button4_Click()
-        Dim app As Outlook.Application = CType(System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(New Guid("0006F03A-0000-0000-C000-000000000046"))), Outlook.Application)
+        Dim app As Outlook.Application = CreateObject("Outlook.Application")
 
         ' Get a reference to the calendar folder.
         Dim ns As Outlook.NameSpace = app.GetNamespace("MAPI")
@@ -647,7 +680,7 @@ Partial Public NotInheritable Class MailSeparator
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & "" & ""
+                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                             psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
@@ -724,7 +757,7 @@ Partial Public NotInheritable Class MailSeparator
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & "" & ""
+                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                             psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
@@ -884,10 +917,10 @@ Partial Public NotInheritable Class MailSeparator
             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
             If reg1 Is Nothing Then
-                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & ""
+                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & "*"""
             Else
                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & """ ""-p" & Replace(Password, """", "\""") & """"
+                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & "*"" ""-p" & Replace(Password, """", "\""") & """"
             End If
 
             psi.WindowStyle = ProcessWindowStyle.Normal
@@ -989,7 +1022,7 @@ Partial Public NotInheritable Class MailSeparator
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName
+                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                             psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
@@ -1065,7 +1098,7 @@ Partial Public NotInheritable Class MailSeparator
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName
+                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
                             psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """ ""-hp" & Replace(Password, """", "\""") & """"
@@ -1223,10 +1256,10 @@ Partial Public NotInheritable Class MailSeparator
             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
             If reg1 Is Nothing Then
-                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & ""
+                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & "*"""
             Else
                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & """ ""-hp" & Replace(Password, """", "\""") & """"
+                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & "*"" ""-hp" & Replace(Password, """", "\""") & """"
             End If
 
             psi.WindowStyle = ProcessWindowStyle.Normal
