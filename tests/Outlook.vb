@@ -15,8 +15,18 @@ Public Class Outlook
 
     ''' <summary>Settings under HKCU\SOFTWARE\7-Zip: a key ("Outlook", "Options\Full"), or a value ("Options\Size=1").</summary>
     Public Sub New(ParamArray settings() As String)
+        ' Mono keeps the registry keys that an AppDomain has used in memory, and misses what the host changed on
+        ' disk since: the settings are written from a new AppDomain each time.
+        Dim domain = AppDomain.CreateDomain("Settings", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        domain.SetData("settings", settings)
+        domain.DoCallBack(AddressOf WriteSettings)
+        AppDomain.Unload(domain)
+        Start("bash", """" & Root & "/stubs/runfolder.sh"" """ & Folder & """").WaitForExit()
+    End Sub
+
+    Private Shared Sub WriteSettings()
         Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\7-Zip", False)
-        For Each setting In settings
+        For Each setting As String In AppDomain.CurrentDomain.GetData("settings")
             Dim pair = setting.Split({"="c}, 2)
             Dim name = "SOFTWARE\7-Zip\" & pair(0)
             If pair.Length = 1 Then
@@ -28,7 +38,6 @@ Public Class Outlook
                 key.Flush()
             End If
         Next
-        Start("bash", """" & Root & "/stubs/runfolder.sh"" """ & Folder & """").WaitForExit()
     End Sub
 
     Private Function Start(program As String, arguments As String) As Process
