@@ -166,7 +166,7 @@ Partial Public NotInheritable Class MailSeparator
             Dim key As Long = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\FM", "Color", 0)
             If New SecurityManager().CheckKey(key) Then RU = key
         Catch ex As Exception
-            ' CheckKey overflows when the serial is 0: no licence then either.
+            ' A stored value that is not a number, or CheckKey's overflow when the serial is 0: no licence either.
         End Try
     End Sub
 

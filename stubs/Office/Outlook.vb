@@ -68,14 +68,10 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Items As New Items(Me)
     End Class
 
-    Public Class Items
+    ''' <summary>A collection that counts from 1, as Outlook's do.</summary>
+    Public MustInherit Class OutlookCollection(Of T)
         Implements IEnumerable
-        Private ReadOnly Folder As MAPIFolder
-        Friend ReadOnly List As New List(Of OutlookItem)
-
-        Friend Sub New(folder As MAPIFolder)
-            Me.Folder = folder
-        End Sub
+        Friend ReadOnly List As New List(Of T)
 
         Public ReadOnly Property Count As Integer
             Get
@@ -83,11 +79,24 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(Index As Object) As Object
+        Default Public ReadOnly Property Item(Index As Object) As T
             Get
                 Return List(CInt(Index) - 1)
             End Get
         End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return List.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Items
+        Inherits OutlookCollection(Of OutlookItem)
+        Private ReadOnly Folder As MAPIFolder
+
+        Friend Sub New(folder As MAPIFolder)
+            Me.Folder = folder
+        End Sub
 
         ''' <summary>Puts the item into this folder, taking it out of the one it was in.</summary>
         Public Sub Add(item As OutlookItem)
@@ -103,10 +112,6 @@ Namespace Microsoft.Office.Interop.Outlook
             List.Clear()
             List.AddRange(sorted)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
     End Class
 
     Public MustInherit Class OutlookItem
@@ -190,34 +195,13 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Attachments
-        Implements IEnumerable
-        Private ReadOnly List As New List(Of Attachment)
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As Attachment
-            Get
-                Return List(CInt(Index) - 1)
-            End Get
-        End Property
+        Inherits OutlookCollection(Of Attachment)
 
         ''' <summary>Attaches the file at the given path.</summary>
         Public Function Add(Source As Object) As Attachment
             Dim attachment As New Attachment(Me, Path.GetFileName(CStr(Source)), File.ReadAllBytes(CStr(Source)))
             List.Add(attachment)
             Return attachment
-        End Function
-
-        Friend Sub Remove(attachment As Attachment)
-            List.Remove(attachment)
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
         End Function
     End Class
 
@@ -247,7 +231,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
 
         Public Sub Delete()
-            Owner.Remove(Me)
+            Owner.List.Remove(Me)
         End Sub
     End Class
 
