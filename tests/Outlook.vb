@@ -11,7 +11,13 @@ Imports Xunit
 ''' but those that the test gives.</summary>
 Public Class Outlook
     Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", ".."))
-    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "7zip-outlook-" & Guid.NewGuid().ToString("N"))
+    Private Shared ReadOnly Runs As String = Path.Combine(Path.GetTempPath(), "7zip-outlook-tests")
+    Public ReadOnly Folder As String = Path.Combine(Runs, Guid.NewGuid().ToString("N"))
+
+    ''' <summary>The run folders of the last test run are kept until the next one starts.</summary>
+    Shared Sub New()
+        If Directory.Exists(Runs) Then Directory.Delete(Runs, True)
+    End Sub
 
     ''' <summary>Settings under HKCU\SOFTWARE\7-Zip: a key ("Outlook", "Options\Full"), or a value ("Options\Size=1").</summary>
     Public Sub New(ParamArray settings() As String)
@@ -19,26 +25,28 @@ Public Class Outlook
         ' disk since: the settings are written from a new AppDomain each time.
         Dim domain = AppDomain.CreateDomain("Settings", Nothing, AppDomain.CurrentDomain.SetupInformation)
         domain.SetData("settings", settings)
-        domain.DoCallBack(AddressOf WriteSettings)
+        domain.DoCallBack(AddressOf SettingsWriter.Write)
         AppDomain.Unload(domain)
         Start("bash", """" & Root & "/stubs/runfolder.sh"" """ & Folder & """").WaitForExit()
     End Sub
 
-    Private Shared Sub WriteSettings()
-        Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\7-Zip", False)
-        For Each setting As String In AppDomain.CurrentDomain.GetData("settings")
-            Dim pair = setting.Split({"="c}, 2)
-            Dim name = "SOFTWARE\7-Zip\" & pair(0)
-            If pair.Length = 1 Then
-                Registry.CurrentUser.CreateSubKey(name).Flush()
-            Else
-                Dim cut = name.LastIndexOf("\"c)
-                Dim key = Registry.CurrentUser.CreateSubKey(name.Substring(0, cut))
-                key.SetValue(name.Substring(cut + 1), pair(1))
-                key.Flush()
-            End If
-        Next
-    End Sub
+    Private NotInheritable Class SettingsWriter
+        Public Shared Sub Write()
+            Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\7-Zip", False)
+            For Each setting As String In AppDomain.CurrentDomain.GetData("settings")
+                Dim pair = setting.Split({"="c}, 2)
+                Dim name = "SOFTWARE\7-Zip\" & pair(0)
+                If pair.Length = 1 Then
+                    Registry.CurrentUser.CreateSubKey(name).Flush()
+                Else
+                    Dim cut = name.LastIndexOf("\"c)
+                    Dim key = Registry.CurrentUser.CreateSubKey(name.Substring(0, cut))
+                    key.SetValue(name.Substring(cut + 1), pair(1))
+                    key.Flush()
+                End If
+            Next
+        End Sub
+    End Class
 
     Private Function Start(program As String, arguments As String) As Process
         Return Process.Start(New ProcessStartInfo(program, arguments) With {.WorkingDirectory = If(Directory.Exists(Folder), Folder, Root),
