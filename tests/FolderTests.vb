@@ -1,3 +1,4 @@
+Imports System.IO
 Imports Xunit
 
 ''' <summary>What the add-in does to whole folders: on selection, and from the buttons of its options dialog.</summary>
@@ -27,6 +28,30 @@ Public Class FolderTests
             Assert.Contains("- Первое | to  | html |  | attachments: small.txt (100 bytes), " & archive & " (", output)
             Assert.Contains("- Второе | to  | html |  | attachments: " & archive & " (", output)
             Assert.Contains(" 3000 ", outlook.SevenZip("l out/" & archive))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FolderPackingLeavesArchivesUsesThePasswordAndNeedsTheArchiver()
+        For Each archiver In {"7-Zip", "WinRAR"}
+            Dim outlook As New Outlook("Options\rar", "Options\PSW", "Options\Pwd=secret")
+            For Each name In {"a.doc", "b.zip", "c.7z"}
+                outlook.MakeFile(name, 10)
+            Next
+            Dim commands = {"folder Архив", "mail Первое", "attach a.doc", "attach b.zip", "attach c.7z",
+                            "click Опции", "press Сжать вложения папки " & archiver, "press OK", "press Отмена", "list", "save out"}
+            Dim archive = "out/a.doc" & Now.ToString("_dd.MM.yyyy") & If(archiver = "7-Zip", ".7z", ".rar")
+            Dim output = outlook.Run(commands)
+            Assert.Contains("  1 вложений в выбранной папке сжато!", output)
+            Assert.Contains("attachments: b.zip (10 bytes), c.7z (10 bytes), a.doc", output)
+            Assert.EndsWith("exit 0", outlook.SevenZip("t -psecret " & archive))
+            Assert.NotEqual("exit 0", outlook.SevenZip("t -pwrong " & archive).Split(vbLf).Last())
+            ' Without the archiver its message is all.
+            File.Delete(Path.Combine(outlook.Folder, If(archiver = "7-Zip", "C:\Program Files\7-Zip\7zG.exe", "C:\Program Files\WinRAR\WinRAR.exe")))
+            Dim missing = outlook.Run(commands)
+            Assert.Contains("  Внимание! " & If(archiver = "7-Zip", "7-zip", "WinRar") & " не обнаружен!", missing)
+            Assert.DoesNotContain("сжато", missing)
+            Assert.Contains("attachments: a.doc (10 bytes), b.zip (10 bytes), c.7z (10 bytes)", missing)
         Next
     End Sub
 

@@ -57,6 +57,10 @@ Public Class StartTests
         Assert.Contains("  SizeTextBox: 5" & vbLf & "  PwdLabel: Пароль архива" & vbLf & "  PwdTextBox: секрет" & vbLf & "  NameLabel", reopened)
         Assert.DoesNotContain("NameTextBox", reopened)
         Assert.DoesNotContain("UsTextBox", reopened)
+        ' The next start shows WinRAR's image, and the dialog that switches WinRAR off brings 7-Zip's back.
+        Dim switched = outlook.Run("ribbon", "click Опции", "press Сжимать WinRAR вместо 7-Zip", "press ОК", "ribbon").Split({"clicked Опции"}, StringSplitOptions.None)
+        Assert.Contains("Сжатие: checked=False, visible=True, image=A00000", switched(0))
+        Assert.Contains("Сжатие: checked=False, visible=True, image=00A000", switched(1))
     End Sub
 
     <Fact>
@@ -67,26 +71,31 @@ Public Class StartTests
                         "  LabelCopyright: Copyright © 2026" & vbLf & "  LabelCompanyName: 7-zip Outlook" & vbLf & "  TextBoxDescription: Сжатие и шифрование", output)
         Assert.Equal("http://www.product-site.example", outlook.Browsed())
         ' A stored key is shown as the licence number, and the registration button is hidden.
-        Dim registered = New Outlook("FM\Color=123456").Run("ribbon", "click Инфо", "press OKButton")
+        Dim registered = New Outlook("FM\Color=123456").Run("ribbon", "click Инфо", "key Escape")
         Assert.Contains("Регистрация: visible=False", registered)
         Assert.Contains("  LabelCompanyName: Лицензия № 123456", registered)
+        ' OK and Esc close it.
+        For Each closed In {output, registered}
+            Assert.Contains("clicked Инфо", closed)
+        Next
     End Sub
 
     <Fact>
     Public Sub RegistrationRefusesAKeyThatDoesNotFit()
         Dim outlook As New Outlook()
         Dim bios = Path.Combine(outlook.Folder, "bios_version")
-        Dim commands = {"click Регистрация", "type KeyTextBox|12345", "press Зарегистрировать", "press OK"}
+        Dim commands = {"click Регистрация", "press Зарегистрировать", "press OK", "type KeyTextBox|12345", "key Enter", "press OK"}
         Try
-            ' With no BIOS version the serial is 0 and CheckKey overflows; with one, CheckKey answers.
+            ' With no BIOS version the serial is 0 and CheckKey overflows; with one, CheckKey answers. The serial counts
+            ' digits and the letters A to F by their place; other characters only take a place.
             Environment.SetEnvironmentVariable("BIOS_VERSION_FILE", bios)
             Dim withoutBios = outlook.Run(commands)
-            File.WriteAllText(bios, "A1" & vbLf)
+            File.WriteAllText(bios, "a1-G2" & vbLf)
             Dim withBios = outlook.Run(commands)
             Assert.Contains("  SerialLabel: Серийный номер: 0", withoutBios)
-            Assert.Contains("  SerialLabel: Серийный номер: 44", withBios)
+            Assert.Contains("  SerialLabel: Серийный номер: 108", withBios)
             For Each output In {withoutBios, withBios}
-                Assert.Contains("window Регистрация" & vbLf & "  Неверный ключ! Программа не зарегистрирована.", output)
+                Assert.Equal(3, output.Split({"window Регистрация" & vbLf & "  Неверный ключ! Программа не зарегистрирована."}, StringSplitOptions.None).Length)
             Next
         Finally
             Environment.SetEnvironmentVariable("BIOS_VERSION_FILE", Nothing)

@@ -178,6 +178,11 @@ Public Class Session
                     If Not control.Enabled Then Throw New InvalidOperationException(rest & " is locked")
                     control.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, {EventArgs.Empty})
                     Console.WriteLine("pressed " & rest)
+                Case "key"
+                    Dim window = OpenWindows().Last()
+                    Show(window)
+                    window.GetType().GetMethod("ProcessDialogKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(window, {[Enum].Parse(GetType(Keys), rest)})
+                    Console.WriteLine("key " & rest)
                 Case "type"
                     Find(OpenWindows().Last(), parts(0)).Text = parts(1)
                     Console.WriteLine("typed " & rest)
