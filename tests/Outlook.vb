@@ -13,6 +13,8 @@ Public Class Outlook
     Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", ".."))
     Private Shared ReadOnly Runs As String = Path.Combine(Path.GetTempPath(), "7zip-outlook-tests")
     Public ReadOnly Folder As String = Path.Combine(Runs, Guid.NewGuid().ToString("N"))
+    ''' <summary>The BIOS version that the WMI stand-in gives the add-in: none until a test writes this file.</summary>
+    Public ReadOnly Bios As String = Path.Combine(Folder, "bios_version")
 
     ''' <summary>The run folders of the last test run are kept until the next one starts.</summary>
     Shared Sub New()
@@ -49,8 +51,10 @@ Public Class Outlook
     End Class
 
     Private Function Start(program As String, arguments As String) As Process
-        Return Process.Start(New ProcessStartInfo(program, arguments) With {.WorkingDirectory = If(Directory.Exists(Folder), Folder, Root),
-            .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True, .StandardOutputEncoding = Encoding.UTF8})
+        Dim info As New ProcessStartInfo(program, arguments) With {.WorkingDirectory = If(Directory.Exists(Folder), Folder, Root),
+            .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True, .StandardOutputEncoding = Encoding.UTF8}
+        info.EnvironmentVariables("BIOS_VERSION_FILE") = Bios
+        Return Process.Start(info)
     End Function
 
     ''' <summary>Writes a file of that size into the run folder, for attach.</summary>

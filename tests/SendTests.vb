@@ -40,19 +40,13 @@ Public Class SendTests
     <Fact>
     Public Sub OneArchivePerFileStaysOffWhileUnregistered()
         ' A key in the registry that SecurityManager does not accept registers nothing: with no BIOS version CheckKey
-        ' overflows, with one it answers no.
+        ' overflows, with one (the WinRAR run) it answers no.
         For Each settings In {New String() {"Outlook", "FM\Color=123456"}, New String() {"Outlook", "FM\Color=123456", "Options\Winrar"}}
             Dim outlook As New Outlook(settings)
             outlook.MakeFile("a.doc", 3000)
-            Dim bios = Path.Combine(outlook.Folder, "bios_version")
-            If settings.Length = 3 Then File.WriteAllText(bios, "A1")
-            Try
-                Environment.SetEnvironmentVariable("BIOS_VERSION_FILE", bios)
-                Dim output = outlook.Run("compose anna@example.org|Отчёт", "attach a.doc", "send", "folder Sent Items", "list")
-                Assert.Contains("attachments: a.doc (3000 bytes)", output)
-            Finally
-                Environment.SetEnvironmentVariable("BIOS_VERSION_FILE", Nothing)
-            End Try
+            If settings.Contains("Options\Winrar") Then File.WriteAllText(outlook.Bios, "A1")
+            Dim output = outlook.Run("compose anna@example.org|Отчёт", "attach a.doc", "send", "folder Sent Items", "list")
+            Assert.Contains("attachments: a.doc (3000 bytes)", output)
         Next
     End Sub
 

@@ -83,23 +83,17 @@ Public Class StartTests
     <Fact>
     Public Sub RegistrationRefusesAKeyThatDoesNotFit()
         Dim outlook As New Outlook()
-        Dim bios = Path.Combine(outlook.Folder, "bios_version")
         Dim commands = {"click Регистрация", "press Зарегистрировать", "press OK", "type KeyTextBox|12345", "key Enter", "press OK"}
-        Try
-            ' With no BIOS version the serial is 0 and CheckKey overflows; with one, CheckKey answers. The serial counts
-            ' digits and the letters A to F by their place; other characters only take a place.
-            Environment.SetEnvironmentVariable("BIOS_VERSION_FILE", bios)
-            Dim withoutBios = outlook.Run(commands)
-            File.WriteAllText(bios, "a1-G2" & vbLf)
-            Dim withBios = outlook.Run(commands)
-            Assert.Contains("  SerialLabel: Серийный номер: 0", withoutBios)
-            Assert.Contains("  SerialLabel: Серийный номер: 108", withBios)
-            For Each output In {withoutBios, withBios}
-                Assert.Equal(3, output.Split({"window Регистрация" & vbLf & "  Неверный ключ! Программа не зарегистрирована."}, StringSplitOptions.None).Length)
-            Next
-        Finally
-            Environment.SetEnvironmentVariable("BIOS_VERSION_FILE", Nothing)
-        End Try
+        ' With no BIOS version the serial is 0 and CheckKey overflows; with one, CheckKey answers. The serial counts
+        ' digits and the letters A to F by their place; other characters only take a place.
+        Dim withoutBios = outlook.Run(commands)
+        File.WriteAllText(outlook.Bios, "a1-G2" & vbLf)
+        Dim withBios = outlook.Run(commands)
+        Assert.Contains("  SerialLabel: Серийный номер: 0", withoutBios)
+        Assert.Contains("  SerialLabel: Серийный номер: 108", withBios)
+        For Each output In {withoutBios, withBios}
+            Assert.Equal(3, output.Split({"window Регистрация" & vbLf & "  Неверный ключ! Программа не зарегистрирована."}, StringSplitOptions.None).Length)
+        Next
         Assert.StartsWith("http://www.addin-support.example/contact.html", outlook.Browsed())
         Assert.Contains("Регистрация: visible=True", outlook.Run("ribbon"))
     End Sub
