@@ -188,9 +188,14 @@ Partial Public NotInheritable Class MailSeparator
 
             Dim NS As Outlook.NameSpace = OL.GetNamespace("MAPI")
             Dim selectedFolder As Outlook.MAPIFolder = NS.PickFolder()
+            If selectedFolder Is Nothing Then Return
             Dim items As Object = selectedFolder.Items
             If items.Count = 0 Then Return
             Num = 0
+            For Each fileName As String In Directory.GetFiles(TempDir)
+                File.Delete(fileName)
+            Next
+
             For i As Integer = items.Count To 1 Step -1
                 Dim objSubItem As Object = items.Item(i)
 
@@ -224,8 +229,6 @@ Partial Public NotInheritable Class MailSeparator
                                 psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                             End If
 
-                            Attach.Delete()
-                            Num = Num + 1
                             psi.WindowStyle = ProcessWindowStyle.Normal
                             psi.UseShellExecute = False
                             psi.RedirectStandardInput = True
@@ -244,6 +247,12 @@ Partial Public NotInheritable Class MailSeparator
                                 End If
 
                             Next
+
+                            If pro.ExitCode = 0 Then
+                                Attach.Delete()
+                                Num = Num + 1
+                            End If
+                            pro.Close()
 
                             objSubItem.Save()
 
@@ -293,10 +302,6 @@ Partial Public NotInheritable Class MailSeparator
                                 psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                             End If
 
-                            Attach.Delete()
-
-                            Num = Num + 1
-
                             psi.WindowStyle = ProcessWindowStyle.Normal
                             psi.UseShellExecute = False
                             psi.RedirectStandardInput = True
@@ -316,6 +321,12 @@ Partial Public NotInheritable Class MailSeparator
 
                             Next
 
+                            If pro.ExitCode = 0 Then
+                                Attach.Delete()
+                                Num = Num + 1
+                            End If
+                            pro.Close()
+
                             objSubItem.Save()
 
                             For Each fileName As String In Directory.GetFiles(TempDir)
@@ -328,6 +339,7 @@ Partial Public NotInheritable Class MailSeparator
             Next
             MsgBox(Num & " вложений в выбранной папке сжато!")
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
         Beep()
     End Sub
@@ -350,9 +362,14 @@ Partial Public NotInheritable Class MailSeparator
 
             Dim NS As Outlook.NameSpace = OL.GetNamespace("MAPI")
             Dim selectedFolder As Outlook.MAPIFolder = NS.PickFolder()
+            If selectedFolder Is Nothing Then Return
             Dim items As Object = selectedFolder.Items
             If items.Count = 0 Then Return
             Num = 0
+            For Each fileName As String In Directory.GetFiles(TempDir)
+                File.Delete(fileName)
+            Next
+
             For i As Integer = items.Count To 1 Step -1
                 Dim objSubItem As Object = items.Item(i)
 
@@ -389,9 +406,6 @@ Partial Public NotInheritable Class MailSeparator
                                 psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
                             End If
 
-                            Attach.Delete()
-
-                            Num = Num + 1
                             psi.WindowStyle = ProcessWindowStyle.Normal
                             psi.UseShellExecute = False
                             psi.RedirectStandardInput = True
@@ -409,6 +423,12 @@ Partial Public NotInheritable Class MailSeparator
                                     objSubItem.Attachments.Add(fileName)
                                 End If
                             Next
+
+                            If pro.ExitCode = 0 Then
+                                Attach.Delete()
+                                Num = Num + 1
+                            End If
+                            pro.Close()
 
                             objSubItem.Save()
 
@@ -457,10 +477,6 @@ Partial Public NotInheritable Class MailSeparator
                                 psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
                             End If
 
-                            Attach.Delete()
-
-                            Num = Num + 1
-
                             psi.WindowStyle = ProcessWindowStyle.Normal
                             psi.UseShellExecute = False
                             psi.RedirectStandardInput = True
@@ -479,6 +495,12 @@ Partial Public NotInheritable Class MailSeparator
                                 End If
                             Next
 
+                            If pro.ExitCode = 0 Then
+                                Attach.Delete()
+                                Num = Num + 1
+                            End If
+                            pro.Close()
+
                             objSubItem.Save()
 
                             For Each fileName As String In Directory.GetFiles(TempDir)
@@ -492,6 +514,7 @@ Partial Public NotInheritable Class MailSeparator
             MsgBox(Num & " вложений в выбранной папке сжато!")
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
         Beep()
     End Sub
@@ -577,7 +600,7 @@ Partial Public NotInheritable Class MailSeparator
             appt2 = CType(myCalendarItems(i - 1), Outlook.AppointmentItem)
 
             With appt1
-                If .Subject = appt2.Subject Then
+                If .Subject = appt2.Subject And .Start = appt2.Start Then
                     .Delete()
                     DelCount = DelCount + 1
                 End If
@@ -646,6 +669,10 @@ Partial Public NotInheritable Class MailSeparator
                 Return
             End If
 
+            For Each fileName As String In Directory.GetFiles(TempDir)
+                File.Delete(fileName)
+            Next
+
             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\rar", False)
 
             If reg1 Is Nothing Then
@@ -686,8 +713,6 @@ Partial Public NotInheritable Class MailSeparator
                             psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                         End If
 
-                        Attach.Delete()
-
                         psi.WindowStyle = ProcessWindowStyle.Normal
                         psi.UseShellExecute = False
                         psi.RedirectStandardInput = True
@@ -706,6 +731,11 @@ Partial Public NotInheritable Class MailSeparator
                             End If
 
                         Next
+
+                        If pro.ExitCode = 0 Then
+                            Attach.Delete()
+                        End If
+                        pro.Close()
 
                         For Each fileName As String In Directory.GetFiles(TempDir)
                             File.Delete(fileName)
@@ -763,8 +793,6 @@ Partial Public NotInheritable Class MailSeparator
                             psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                         End If
 
-                        Attach.Delete()
-
                         psi.WindowStyle = ProcessWindowStyle.Normal
                         psi.UseShellExecute = False
                         psi.RedirectStandardInput = True
@@ -784,6 +812,11 @@ Partial Public NotInheritable Class MailSeparator
 
                         Next
 
+                        If pro.ExitCode = 0 Then
+                            Attach.Delete()
+                        End If
+                        pro.Close()
+
                         For Each fileName As String In Directory.GetFiles(TempDir)
                             File.Delete(fileName)
                         Next
@@ -795,6 +828,7 @@ Partial Public NotInheritable Class MailSeparator
             End If
 
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
         GC.Collect()
@@ -835,6 +869,10 @@ Partial Public NotInheritable Class MailSeparator
 
             Size = WZ * 1024
 
+            For Each fileName As String In Directory.GetFiles(TempDir)
+                File.Delete(fileName)
+            Next
+
             Dim rek2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\rar", False)
 
             If rek2 Is Nothing Then
@@ -842,7 +880,9 @@ Partial Public NotInheritable Class MailSeparator
                     Dim Attach As Outlook.Attachment = item.Attachments(i)
 
                     If Attach.Size >= Size And (Right(Attach.FileName, 2) <> "7z") Then
-                        Attach.SaveAsFile(TempDir & Path.GetFileName(Attach.FileName))
+                        Dim AttachName As String = Path.GetFileName(Attach.FileName)
+                        If Directory.GetFiles(TempDir, AttachName).Length > 0 Then AttachName = Path.GetFileNameWithoutExtension(AttachName) & " (" & i & ")" & Path.GetExtension(AttachName)
+                        Attach.SaveAsFile(TempDir & AttachName)
                     End If
                 Next
             Else
@@ -860,39 +900,12 @@ Partial Public NotInheritable Class MailSeparator
                                                 Right(Attach.FileName, 3) <> F15 And
                                                 Right(Attach.FileName, 3) <> F16 And
                                                 Right(Attach.FileName, 3) <> F17) Then
-                        Attach.SaveAsFile(TempDir & Path.GetFileName(Attach.FileName))
+                        Dim AttachName As String = Path.GetFileName(Attach.FileName)
+                        If Directory.GetFiles(TempDir, AttachName).Length > 0 Then AttachName = Path.GetFileNameWithoutExtension(AttachName) & " (" & i & ")" & Path.GetExtension(AttachName)
+                        Attach.SaveAsFile(TempDir & AttachName)
                     End If
                 Next
 
-            End If
-
-            If rek2 Is Nothing Then
-                For i As Integer = item.Attachments.Count To 1 Step -1
-                    Dim Attach As Outlook.Attachment = item.Attachments(i)
-
-                    If (Right(Attach.FileName, 2) <> "7z") And Attach.Size >= Size Then
-                        Attach.Delete()
-                    End If
-                Next
-
-            Else
-
-                For i As Integer = item.Attachments.Count To 1 Step -1
-                    Dim Attach As Outlook.Attachment = item.Attachments(i)
-
-                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
-                                                Right(Attach.FileName, 3) <> F9 And
-                                                Right(Attach.FileName, 3) <> F10 And
-                                                Right(Attach.FileName, 3) <> F11 And
-                                                Right(Attach.FileName, 3) <> F12 And
-                                                Right(Attach.FileName, 3) <> F13 And
-                                                Right(Attach.FileName, 3) <> F14 And
-                                                Right(Attach.FileName, 3) <> F15 And
-                                                Right(Attach.FileName, 3) <> F16 And
-                                                Right(Attach.FileName, 3) <> F17) Then
-                        Attach.Delete()
-                    End If
-                Next
             End If
 
             If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
@@ -941,11 +954,44 @@ Partial Public NotInheritable Class MailSeparator
                 End If
 
             Next
+
+            If pro.ExitCode = 0 Then
+                If rek2 Is Nothing Then
+                    For i As Integer = item.Attachments.Count To 1 Step -1
+                        Dim Attach As Outlook.Attachment = item.Attachments(i)
+
+                        If (Right(Attach.FileName, 2) <> "7z") And Attach.Size >= Size Then
+                            Attach.Delete()
+                        End If
+                    Next
+
+                Else
+
+                    For i As Integer = item.Attachments.Count To 1 Step -1
+                        Dim Attach As Outlook.Attachment = item.Attachments(i)
+
+                        If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
+                                                    Right(Attach.FileName, 3) <> F9 And
+                                                    Right(Attach.FileName, 3) <> F10 And
+                                                    Right(Attach.FileName, 3) <> F11 And
+                                                    Right(Attach.FileName, 3) <> F12 And
+                                                    Right(Attach.FileName, 3) <> F13 And
+                                                    Right(Attach.FileName, 3) <> F14 And
+                                                    Right(Attach.FileName, 3) <> F15 And
+                                                    Right(Attach.FileName, 3) <> F16 And
+                                                    Right(Attach.FileName, 3) <> F17) Then
+                            Attach.Delete()
+                        End If
+                    Next
+                End If
+            End If
+            pro.Close()
             For Each fileName As String In Directory.GetFiles(TempDir)
                 File.Delete(fileName)
             Next
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
 
         GC.Collect()
@@ -988,6 +1034,10 @@ Partial Public NotInheritable Class MailSeparator
                 Return
             End If
 
+            For Each fileName As String In Directory.GetFiles(TempDir)
+                File.Delete(fileName)
+            Next
+
             Dim WZ As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
 
             Dim Size As String = WZ * 1024
@@ -1028,8 +1078,6 @@ Partial Public NotInheritable Class MailSeparator
                             psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
                         End If
 
-                        Attach.Delete()
-
                         psi.WindowStyle = ProcessWindowStyle.Normal
                         psi.UseShellExecute = False
                         psi.RedirectStandardInput = True
@@ -1047,6 +1095,11 @@ Partial Public NotInheritable Class MailSeparator
                                 item.Attachments.Add(fileName)
                             End If
                         Next
+
+                        If pro.ExitCode = 0 Then
+                            Attach.Delete()
+                        End If
+                        pro.Close()
 
                         For Each fileName As String In Directory.GetFiles(TempDir)
                             File.Delete(fileName)
@@ -1104,8 +1157,6 @@ Partial Public NotInheritable Class MailSeparator
                             psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """ ""-hp" & Replace(Password, """", "\""") & """"
                         End If
 
-                        Attach.Delete()
-
                         psi.WindowStyle = ProcessWindowStyle.Normal
                         psi.UseShellExecute = False
                         psi.RedirectStandardInput = True
@@ -1125,6 +1176,11 @@ Partial Public NotInheritable Class MailSeparator
 
                         Next
 
+                        If pro.ExitCode = 0 Then
+                            Attach.Delete()
+                        End If
+                        pro.Close()
+
                         For Each fileName As String In Directory.GetFiles(TempDir)
                             File.Delete(fileName)
                         Next
@@ -1135,6 +1191,7 @@ Partial Public NotInheritable Class MailSeparator
             End If
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
         GC.Collect()
         GC.WaitForPendingFinalizers()
@@ -1177,6 +1234,10 @@ Partial Public NotInheritable Class MailSeparator
 
             Size = WZ * 1024
 
+            For Each fileName As String In Directory.GetFiles(TempDir)
+                File.Delete(fileName)
+            Next
+
             Dim rek2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\rar", False)
 
             If rek2 Is Nothing Then
@@ -1184,7 +1245,9 @@ Partial Public NotInheritable Class MailSeparator
                     Dim Attach As Outlook.Attachment = item.Attachments(i)
 
                     If (Right(Attach.FileName, 3) <> "rar") And Attach.Size >= Size Then
-                        Attach.SaveAsFile(TempDir & Path.GetFileName(Attach.FileName))
+                        Dim AttachName As String = Path.GetFileName(Attach.FileName)
+                        If Directory.GetFiles(TempDir, AttachName).Length > 0 Then AttachName = Path.GetFileNameWithoutExtension(AttachName) & " (" & i & ")" & Path.GetExtension(AttachName)
+                        Attach.SaveAsFile(TempDir & AttachName)
                     End If
                 Next
             Else
@@ -1202,36 +1265,9 @@ Partial Public NotInheritable Class MailSeparator
                                                 Right(Attach.FileName, 3) <> F15 And
                                                 Right(Attach.FileName, 3) <> F16 And
                                                 Right(Attach.FileName, 3) <> F17) Then
-                        Attach.SaveAsFile(TempDir & Path.GetFileName(Attach.FileName))
-                    End If
-                Next
-            End If
-
-            If rek2 Is Nothing Then
-                For i As Integer = item.Attachments.Count To 1 Step -1
-                    Dim Attach As Outlook.Attachment = item.Attachments(i)
-
-                    If (Right(Attach.FileName, 3) <> "rar") And Attach.Size >= Size Then
-                        Attach.Delete()
-                    End If
-                Next
-
-            Else
-
-                For i As Integer = item.Attachments.Count To 1 Step -1
-                    Dim Attach As Outlook.Attachment = item.Attachments(i)
-
-                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
-                                                Right(Attach.FileName, 3) <> F9 And
-                                                Right(Attach.FileName, 3) <> F10 And
-                                                Right(Attach.FileName, 3) <> F11 And
-                                                Right(Attach.FileName, 3) <> F12 And
-                                                Right(Attach.FileName, 3) <> F13 And
-                                                Right(Attach.FileName, 3) <> F14 And
-                                                Right(Attach.FileName, 3) <> F15 And
-                                                Right(Attach.FileName, 3) <> F16 And
-                                                Right(Attach.FileName, 3) <> F17) Then
-                        Attach.Delete()
+                        Dim AttachName As String = Path.GetFileName(Attach.FileName)
+                        If Directory.GetFiles(TempDir, AttachName).Length > 0 Then AttachName = Path.GetFileNameWithoutExtension(AttachName) & " (" & i & ")" & Path.GetExtension(AttachName)
+                        Attach.SaveAsFile(TempDir & AttachName)
                     End If
                 Next
             End If
@@ -1280,11 +1316,44 @@ Partial Public NotInheritable Class MailSeparator
                 End If
             Next
 
+            If pro.ExitCode = 0 Then
+                If rek2 Is Nothing Then
+                    For i As Integer = item.Attachments.Count To 1 Step -1
+                        Dim Attach As Outlook.Attachment = item.Attachments(i)
+
+                        If (Right(Attach.FileName, 3) <> "rar") And Attach.Size >= Size Then
+                            Attach.Delete()
+                        End If
+                    Next
+
+                Else
+
+                    For i As Integer = item.Attachments.Count To 1 Step -1
+                        Dim Attach As Outlook.Attachment = item.Attachments(i)
+
+                        If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
+                                                    Right(Attach.FileName, 3) <> F9 And
+                                                    Right(Attach.FileName, 3) <> F10 And
+                                                    Right(Attach.FileName, 3) <> F11 And
+                                                    Right(Attach.FileName, 3) <> F12 And
+                                                    Right(Attach.FileName, 3) <> F13 And
+                                                    Right(Attach.FileName, 3) <> F14 And
+                                                    Right(Attach.FileName, 3) <> F15 And
+                                                    Right(Attach.FileName, 3) <> F16 And
+                                                    Right(Attach.FileName, 3) <> F17) Then
+                            Attach.Delete()
+                        End If
+                    Next
+                End If
+            End If
+            pro.Close()
+
             For Each fileName As String In Directory.GetFiles(TempDir)
                 File.Delete(fileName)
             Next
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
         GC.Collect()
         GC.WaitForPendingFinalizers()
@@ -1351,6 +1420,7 @@ Partial Public NotInheritable Class MailSeparator
         End If
 
         Dim inspector As Microsoft.Office.Interop.Outlook.Inspector = Application.ActiveInspector()
+        If inspector Is Nothing Then Return
         Dim Commandbars As Microsoft.Office.Core.CommandBars = inspector.CommandBars
         Dim Sig As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\Sig", False)
         Dim rek As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Outlook", False)

@@ -46,12 +46,13 @@ Public Class SevenZip
             ' Checked already holds the new state when Click fires, so the key is created or
             ' deleted to match the button.
             If ToggleButton1.Checked = True Then
-                My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\7-Zip\Outlook")
+                My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\7-Zip\Outlook").Close()
 
             Else
 
                 Dim RegKey As RegistryKey
                 RegKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Outlook", True)
+                If RegKey IsNot Nothing Then RegKey.Close()
                 ' DeleteSubKey throws when the key is already gone. The empty Catch swallows that,
                 ' and the button keeps its clicked state.
                 My.Computer.Registry.CurrentUser.DeleteSubKey("SOFTWARE\7-Zip\Outlook")
@@ -67,12 +68,13 @@ Public Class SevenZip
         'Кнопка "Шифр" флаг в реестр
         Try
             If ToggleButton2.Checked = True Then
-                My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\7-Zip\Options\PSW")
+                My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\7-Zip\Options\PSW").Close()
 
             Else
 
                 Dim RegKey As RegistryKey
                 RegKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", True)
+                If RegKey IsNot Nothing Then RegKey.Close()
                 My.Computer.Registry.CurrentUser.DeleteSubKey("SOFTWARE\7-Zip\Options\PSW")
 
             End If
@@ -88,7 +90,7 @@ Public Class SevenZip
             Try
                 AboutBox.ShowDialog()
             Finally
-                AboutBox.Close()
+                AboutBox.Dispose()
             End Try
         End If
 
@@ -108,7 +110,7 @@ Public Class SevenZip
                     Me.ToggleButton1.Image = My.Resources.Resource1._7zipAr
                 End If
             Finally
-                MyDialog.Close()
+                MyDialog.Dispose()
             End Try
         End If
 

@@ -46,8 +46,19 @@ Public Class FolderTests
             Assert.Contains("attachments: b.zip (10 bytes), c.7z (10 bytes), a.doc", output)
             Assert.EndsWith("exit 0", outlook.SevenZip("t -psecret " & archive))
             Assert.NotEqual("exit 0", outlook.SevenZip("t -pwrong " & archive).Split(vbLf).Last())
+            Dim program = If(archiver = "7-Zip", "C:\Program Files\7-Zip\7zG.exe", "C:\Program Files\WinRAR\WinRAR.exe")
+            ' An archiver that the user cancels (code 255) leaves the attachment, and a missing temp folder is reported.
+            File.WriteAllText(Path.Combine(outlook.Folder, program.Replace("\", "/")), "#!/bin/sh" & vbLf & "exit 255" & vbLf)
+            Dim cancelled = outlook.Run(commands)
+            Assert.Contains("  0 вложений в выбранной папке сжато!", cancelled)
+            Directory.Delete(Path.Combine(outlook.Folder, "C:\7-zip mail\"))
+            Dim noTemp = outlook.Run(commands)
+            Assert.Contains("  Could not find a part of the path", noTemp)
+            For Each failed In {cancelled, noTemp}
+                Assert.Contains("attachments: a.doc (10 bytes), b.zip (10 bytes), c.7z (10 bytes)", failed)
+            Next
             ' Without the archiver its message is all.
-            File.Delete(Path.Combine(outlook.Folder, If(archiver = "7-Zip", "C:\Program Files\7-Zip\7zG.exe", "C:\Program Files\WinRAR\WinRAR.exe")))
+            File.Delete(Path.Combine(outlook.Folder, program))
             Dim missing = outlook.Run(commands)
             Assert.Contains("  Внимание! " & If(archiver = "7-Zip", "7-zip", "WinRar") & " не обнаружен!", missing)
             Assert.DoesNotContain("сжато", missing)
@@ -67,11 +78,12 @@ Public Class FolderTests
 
     <Fact>
     Public Sub CalendarDuplicatesAreDeleted()
-        Dim output = New Outlook().Run("appt Встреча|2026-01-12 10:00|", "appt Встреча|2026-01-10 10:00|", "appt Старое|2001-01-01 01:00|",
+        ' The same subject at another time is no duplicate.
+        Dim output = New Outlook().Run("appt Встреча|2026-01-12 10:00|", "appt Встреча|2026-01-10 10:00|", "appt Встреча|2026-01-12 10:00|", "appt Старое|2001-01-01 01:00|",
                                        "appt Импорт|2026-01-11 09:00|Календарь", "appt Обед|2026-01-12 13:00|", "folder Calendar",
                                        "click Опции", "press Удалить дубликаты календаря", "press OK", "press Отмена", "list")
         Assert.Contains("window Удаление дубликатов календаря" & vbLf & "  3 дубликатов удалено!", output)
-        Assert.Equal({"- Встреча | 2026-01-10 10:00 | ", "- Обед | 2026-01-12 13:00 | "}, Outlook.Items(output))
+        Assert.Equal({"- Встреча | 2026-01-10 10:00 | ", "- Встреча | 2026-01-12 10:00 | ", "- Обед | 2026-01-12 13:00 | "}, Outlook.Items(output))
     End Sub
 
 End Class

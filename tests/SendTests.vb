@@ -13,14 +13,22 @@ Public Class SendTests
         outlook.MakeFile("big.txt", 2048)
         outlook.MakeFile("small.txt", 2047)
         outlook.MakeFile("old.7z", 3000)
+        ' A second big.doc from another folder, and a file that an earlier run left in the temp folder.
+        Directory.CreateDirectory(Path.Combine(outlook.Folder, "copy"))
+        outlook.MakeFile("copy/big.doc", 3500)
+        File.WriteAllText(Path.Combine(outlook.Folder, "C:\7-zip mail\", "left.txt"), "left")
         Dim archive = "Письма_" & Now.Year & ".7z"
         Dim output = outlook.Run("compose anna@example.org|Отчёт", "attach big.doc", "attach big.txt", "attach small.txt", "attach old.7z",
-                                 "send", "folder Sent Items", "list", "save out")
+                                 "attach copy/big.doc", "send", "folder Sent Items", "list", "save out")
         Assert.Contains("attachments: small.txt (2047 bytes), old.7z (3000 bytes), " & archive & " (", output)
         Dim listing = outlook.SevenZip("l ""-pСе\""крет"" out/" & archive)
         Assert.Contains("big.doc", listing)
+        Assert.Contains(" 3500 ", listing)
+        Assert.Contains(" 4096 ", listing)
+        Assert.Contains("big (1).doc", listing)
         Assert.Contains("big.txt", listing)
         Assert.DoesNotContain("small.txt", listing)
+        Assert.DoesNotContain("left.txt", listing)
         Assert.NotEqual("exit 0", outlook.SevenZip("t -pwrong out/" & archive).Split(vbLf).Last())
     End Sub
 
@@ -29,10 +37,16 @@ Public Class SendTests
         Dim outlook As New Outlook("Outlook", "Options\Full", "Options\Winrar", "Options\PSW", "Options\Pwd=secret", "Options\Name=Почта")
         outlook.MakeFile("a.doc", 3000)
         outlook.MakeFile("b.xls", 1000)
-        Dim output = outlook.Run("compose anna@example.org|Отчёт", "attach a.doc", "attach b.xls", "send", "folder Sent Items", "list", "save out")
+        Directory.CreateDirectory(Path.Combine(outlook.Folder, "copy"))
+        outlook.MakeFile("copy/a.doc", 2000)
+        File.WriteAllText(Path.Combine(outlook.Folder, "C:\7-zip mail\", "left.txt"), "left")
+        Dim output = outlook.Run("compose anna@example.org|Отчёт", "attach a.doc", "attach b.xls", "attach copy/a.doc", "send", "folder Sent Items", "list", "save out")
         Assert.Contains("attachments: Почта.rar (", output)
         Dim listing = outlook.SevenZip("l -psecret out/Почта.rar")
         Assert.Contains("a.doc", listing)
+        Assert.Contains("a (1).doc", listing)
+        Assert.Contains(" 2000 ", listing)
+        Assert.DoesNotContain("left.txt", listing)
         Assert.Contains("b.xls", listing)
         Assert.NotEqual("exit 0", outlook.SevenZip("l -pwrong out/Почта.rar").Split(vbLf).Last())
     End Sub
@@ -67,7 +81,7 @@ Public Class SendTests
     End Sub
 
     <Fact>
-    Public Sub NothingIsPackedWithCompressionOffOrWithoutTheArchiver()
+    Public Sub NothingIsPackedWithCompressionOffOrWithoutTheArchiverOrWhenPackingFails()
         Dim outlook As New Outlook("Options\Full", "Options\Name=all")
         outlook.MakeFile("a.doc", 3000)
         File.Delete(Path.Combine(outlook.Folder, "C:\Program Files\7-Zip\7zG.exe"))
@@ -78,6 +92,20 @@ Public Class SendTests
         Assert.Contains("  Внимание! 7-zip не обнаружен!\nДля работы программы установите 7-zip", output)
         Assert.Contains("- missing | to anna@example.org | html | ", output)
         Assert.Equal(2, Outlook.Items(output).Count(Function(line) line.EndsWith("attachments: a.doc (3000 bytes)")))
+        ' An archiver that the user cancels (code 255), and a missing temp folder, which is reported: the attachment stays.
+        For Each winRar In {False, True}
+            Dim failing As New Outlook(If(winRar, {"Outlook", "Options\Full", "Options\Winrar"}, {"Outlook", "Options\Full"}))
+            failing.MakeFile("a.doc", 3000)
+            Dim archiver = If(winRar, "C:/Program Files/WinRAR/WinRAR.exe", "C:/Program Files/7-Zip/7zG.exe")
+            File.WriteAllText(Path.Combine(failing.Folder, archiver), "#!/bin/sh" & vbLf & "exit 255" & vbLf)
+            Dim cancelled = failing.Run("compose anna@example.org|x", "attach a.doc", "send", "folder Sent Items", "list")
+            Directory.Delete(Path.Combine(failing.Folder, "C:\7-zip mail\"))
+            Dim noTemp = failing.Run("compose anna@example.org|x", "attach a.doc", "send", "press OK", "folder Sent Items", "list")
+            Assert.Contains("  Could not find a part of the path", noTemp)
+            For Each failed In {cancelled, noTemp}
+                Assert.Contains("- x | to anna@example.org | html |  | attachments: a.doc (3000 bytes)", failed)
+            Next
+        Next
     End Sub
 
     <Fact>
@@ -119,12 +147,16 @@ Public Class SendTests
                                  "compose anna@example.org|html", "body Текст", "attach a.doc", "send",
                                  "compose anna@example.org|rtf", "format rtf", "body Текст", "attach a.doc", "send",
                                  "compose anna@example.org|none", "format plain", "body Текст", "send",
+                                 "compose anna@example.org|inline", "format plain", "body Текст", "attach a.doc", "send inline",
                                  "folder Sent Items", "list")
         Dim line = "<a href=""http://www.mailpack.example""><small>7-zip Outlook</small></a><small> в. 1.0.0.0</small></a>"
         Assert.Contains("- plain | to anna@example.org | plain | Текст" & Version & " |", output)
         Assert.Contains("- html | to anna@example.org | html | <html><body>Текст</body></html>" & line & " |", output)
         Assert.Contains("- rtf | to anna@example.org | rtf | <html><body>Текст</body></html>" & line & " |", output)
         Assert.Contains("- none | to anna@example.org | plain | Текст |", output)
+        ' A reply written in the reading pane has no inspector: it goes as it is.
+        Assert.Contains("- inline | to anna@example.org | plain | Текст |", output)
+        Assert.DoesNotContain("error:", output)
     End Sub
 
     <Fact>

@@ -156,7 +156,7 @@ Public Class Session
                     App.ActiveExplorer().SelectAll()
                     Console.WriteLine("selected " & App.ActiveExplorer().Selection.Count & " items")
                 Case "send"
-                    Composed.Display()
+                    If rest = "inline" Then App.ActiveInspector()?.Close() Else Composed.Display()
                     Dim cancelled = App.RaiseItemSend(Composed)
                     App.ActiveInspector()?.Close()
                     If Not cancelled Then Outlook.Application.Folder("Sent Items").Items.Add(Composed)
