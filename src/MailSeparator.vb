@@ -139,16 +139,16 @@ Partial Public NotInheritable Class MailSeparator
 
     ' Endings of files that already are archives, as Right(FileName, 3) gives them: with the option "rar" such
     ' attachments are not packed again.
-    Friend Const F8 As String = "rar"
-    Friend Const F9 As String = "zip"
-    Friend Const F10 As String = ".7z"
-    Friend Const F11 As String = ".gz"
-    Friend Const F12 As String = "bz2"
-    Friend Const F13 As String = ".xz"
-    Friend Const F14 As String = "tar"
-    Friend Const F15 As String = "cab"
-    Friend Const F16 As String = "arj"
-    Friend Const F17 As String = "lzh"
+    Friend Const RarEnding As String = "rar"
+    Friend Const ZipEnding As String = "zip"
+    Friend Const SevenZipEnding As String = ".7z"
+    Friend Const GzEnding As String = ".gz"
+    Friend Const Bz2Ending As String = "bz2"
+    Friend Const XzEnding As String = ".xz"
+    Friend Const TarEnding As String = "tar"
+    Friend Const CabEnding As String = "cab"
+    Friend Const ArjEnding As String = "arj"
+    Friend Const LzhEnding As String = "lzh"
 
     ' The licence: the key stored in HKCU\SOFTWARE\7-Zip\FM, value Color, when SecurityManager accepts it, else 0.
     Friend Shared RU As Long
@@ -272,16 +272,16 @@ Partial Public NotInheritable Class MailSeparator
 
                         Dim SaveSize As String = Size * 1024
 
-                        If Attach.Size >= SaveSize And (Right(Attach.FileName, 3) <> F8 And
-                                                        Right(Attach.FileName, 3) <> F9 And
-                                                        Right(Attach.FileName, 3) <> F10 And
-                                                        Right(Attach.FileName, 3) <> F11 And
-                                                        Right(Attach.FileName, 3) <> F12 And
-                                                        Right(Attach.FileName, 3) <> F13 And
-                                                        Right(Attach.FileName, 3) <> F14 And
-                                                        Right(Attach.FileName, 3) <> F15 And
-                                                        Right(Attach.FileName, 3) <> F16 And
-                                                        Right(Attach.FileName, 3) <> F17) Then
+                        If Attach.Size >= SaveSize And (Right(Attach.FileName, 3) <> RarEnding And
+                                                        Right(Attach.FileName, 3) <> ZipEnding And
+                                                        Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                        Right(Attach.FileName, 3) <> GzEnding And
+                                                        Right(Attach.FileName, 3) <> Bz2Ending And
+                                                        Right(Attach.FileName, 3) <> XzEnding And
+                                                        Right(Attach.FileName, 3) <> TarEnding And
+                                                        Right(Attach.FileName, 3) <> CabEnding And
+                                                        Right(Attach.FileName, 3) <> ArjEnding And
+                                                        Right(Attach.FileName, 3) <> LzhEnding) Then
 
                             Dim AttachName As String = Path.GetFileName(Attach.FileName)
                             Attach.SaveAsFile(TempDir & AttachName)
@@ -447,16 +447,16 @@ Partial Public NotInheritable Class MailSeparator
 
                         Dim SaveSize As String = Size * 1024
 
-                        If Attach.Size >= SaveSize And (Right(Attach.FileName, 3) <> F8 And
-                                                        Right(Attach.FileName, 3) <> F9 And
-                                                        Right(Attach.FileName, 3) <> F10 And
-                                                        Right(Attach.FileName, 3) <> F11 And
-                                                        Right(Attach.FileName, 3) <> F12 And
-                                                        Right(Attach.FileName, 3) <> F13 And
-                                                        Right(Attach.FileName, 3) <> F14 And
-                                                        Right(Attach.FileName, 3) <> F15 And
-                                                        Right(Attach.FileName, 3) <> F16 And
-                                                        Right(Attach.FileName, 3) <> F17) Then
+                        If Attach.Size >= SaveSize And (Right(Attach.FileName, 3) <> RarEnding And
+                                                        Right(Attach.FileName, 3) <> ZipEnding And
+                                                        Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                        Right(Attach.FileName, 3) <> GzEnding And
+                                                        Right(Attach.FileName, 3) <> Bz2Ending And
+                                                        Right(Attach.FileName, 3) <> XzEnding And
+                                                        Right(Attach.FileName, 3) <> TarEnding And
+                                                        Right(Attach.FileName, 3) <> CabEnding And
+                                                        Right(Attach.FileName, 3) <> ArjEnding And
+                                                        Right(Attach.FileName, 3) <> LzhEnding) Then
 
                             Dim AttachName As String = Path.GetFileName(Attach.FileName)
                             Attach.SaveAsFile(TempDir & AttachName)
@@ -757,16 +757,16 @@ Partial Public NotInheritable Class MailSeparator
 
                     Dim SaveSize As String = Size * 1024
 
-                    If Attach.Size >= SaveSize And (Right(Attach.FileName, 3) <> F8 And
-                                                    Right(Attach.FileName, 3) <> F9 And
-                                                    Right(Attach.FileName, 3) <> F10 And
-                                                    Right(Attach.FileName, 3) <> F11 And
-                                                    Right(Attach.FileName, 3) <> F12 And
-                                                    Right(Attach.FileName, 3) <> F13 And
-                                                    Right(Attach.FileName, 3) <> F14 And
-                                                    Right(Attach.FileName, 3) <> F15 And
-                                                    Right(Attach.FileName, 3) <> F16 And
-                                                    Right(Attach.FileName, 3) <> F17) Then
+                    If Attach.Size >= SaveSize And (Right(Attach.FileName, 3) <> RarEnding And
+                                                    Right(Attach.FileName, 3) <> ZipEnding And
+                                                    Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                    Right(Attach.FileName, 3) <> GzEnding And
+                                                    Right(Attach.FileName, 3) <> Bz2Ending And
+                                                    Right(Attach.FileName, 3) <> XzEnding And
+                                                    Right(Attach.FileName, 3) <> TarEnding And
+                                                    Right(Attach.FileName, 3) <> CabEnding And
+                                                    Right(Attach.FileName, 3) <> ArjEnding And
+                                                    Right(Attach.FileName, 3) <> LzhEnding) Then
 
                         Dim AttachName As String = Path.GetFileName(Attach.FileName)
                         Attach.SaveAsFile(TempDir & AttachName)
@@ -890,16 +890,16 @@ Partial Public NotInheritable Class MailSeparator
                 For i As Integer = item.Attachments.Count To 1 Step -1
                     Dim Attach As Outlook.Attachment = item.Attachments(i)
 
-                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
-                                                Right(Attach.FileName, 3) <> F9 And
-                                                Right(Attach.FileName, 3) <> F10 And
-                                                Right(Attach.FileName, 3) <> F11 And
-                                                Right(Attach.FileName, 3) <> F12 And
-                                                Right(Attach.FileName, 3) <> F13 And
-                                                Right(Attach.FileName, 3) <> F14 And
-                                                Right(Attach.FileName, 3) <> F15 And
-                                                Right(Attach.FileName, 3) <> F16 And
-                                                Right(Attach.FileName, 3) <> F17) Then
+                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> RarEnding And
+                                                Right(Attach.FileName, 3) <> ZipEnding And
+                                                Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                Right(Attach.FileName, 3) <> GzEnding And
+                                                Right(Attach.FileName, 3) <> Bz2Ending And
+                                                Right(Attach.FileName, 3) <> XzEnding And
+                                                Right(Attach.FileName, 3) <> TarEnding And
+                                                Right(Attach.FileName, 3) <> CabEnding And
+                                                Right(Attach.FileName, 3) <> ArjEnding And
+                                                Right(Attach.FileName, 3) <> LzhEnding) Then
                         Dim AttachName As String = Path.GetFileName(Attach.FileName)
                         If Directory.GetFiles(TempDir, AttachName).Length > 0 Then AttachName = Path.GetFileNameWithoutExtension(AttachName) & " (" & i & ")" & Path.GetExtension(AttachName)
                         Attach.SaveAsFile(TempDir & AttachName)
@@ -970,16 +970,16 @@ Partial Public NotInheritable Class MailSeparator
                     For i As Integer = item.Attachments.Count To 1 Step -1
                         Dim Attach As Outlook.Attachment = item.Attachments(i)
 
-                        If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
-                                                    Right(Attach.FileName, 3) <> F9 And
-                                                    Right(Attach.FileName, 3) <> F10 And
-                                                    Right(Attach.FileName, 3) <> F11 And
-                                                    Right(Attach.FileName, 3) <> F12 And
-                                                    Right(Attach.FileName, 3) <> F13 And
-                                                    Right(Attach.FileName, 3) <> F14 And
-                                                    Right(Attach.FileName, 3) <> F15 And
-                                                    Right(Attach.FileName, 3) <> F16 And
-                                                    Right(Attach.FileName, 3) <> F17) Then
+                        If Attach.Size >= Size And (Right(Attach.FileName, 3) <> RarEnding And
+                                                    Right(Attach.FileName, 3) <> ZipEnding And
+                                                    Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                    Right(Attach.FileName, 3) <> GzEnding And
+                                                    Right(Attach.FileName, 3) <> Bz2Ending And
+                                                    Right(Attach.FileName, 3) <> XzEnding And
+                                                    Right(Attach.FileName, 3) <> TarEnding And
+                                                    Right(Attach.FileName, 3) <> CabEnding And
+                                                    Right(Attach.FileName, 3) <> ArjEnding And
+                                                    Right(Attach.FileName, 3) <> LzhEnding) Then
                             Attach.Delete()
                         End If
                     Next
@@ -1118,16 +1118,16 @@ Partial Public NotInheritable Class MailSeparator
                 For i As Integer = item.Attachments.Count To 1 Step -1
                     Dim Attach As Outlook.Attachment = item.Attachments(i)
 
-                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
-                                                Right(Attach.FileName, 3) <> F9 And
-                                                Right(Attach.FileName, 3) <> F10 And
-                                                Right(Attach.FileName, 3) <> F11 And
-                                                Right(Attach.FileName, 3) <> F12 And
-                                                Right(Attach.FileName, 3) <> F13 And
-                                                Right(Attach.FileName, 3) <> F14 And
-                                                Right(Attach.FileName, 3) <> F15 And
-                                                Right(Attach.FileName, 3) <> F16 And
-                                                Right(Attach.FileName, 3) <> F17) Then
+                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> RarEnding And
+                                                Right(Attach.FileName, 3) <> ZipEnding And
+                                                Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                Right(Attach.FileName, 3) <> GzEnding And
+                                                Right(Attach.FileName, 3) <> Bz2Ending And
+                                                Right(Attach.FileName, 3) <> XzEnding And
+                                                Right(Attach.FileName, 3) <> TarEnding And
+                                                Right(Attach.FileName, 3) <> CabEnding And
+                                                Right(Attach.FileName, 3) <> ArjEnding And
+                                                Right(Attach.FileName, 3) <> LzhEnding) Then
 
                         Dim AttachName As String = Path.GetFileName(Attach.FileName)
                         Attach.SaveAsFile(TempDir & AttachName)
@@ -1255,16 +1255,16 @@ Partial Public NotInheritable Class MailSeparator
                 For i As Integer = item.Attachments.Count To 1 Step -1
                     Dim Attach As Outlook.Attachment = item.Attachments(i)
 
-                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
-                                                Right(Attach.FileName, 3) <> F9 And
-                                                Right(Attach.FileName, 3) <> F10 And
-                                                Right(Attach.FileName, 3) <> F11 And
-                                                Right(Attach.FileName, 3) <> F12 And
-                                                Right(Attach.FileName, 3) <> F13 And
-                                                Right(Attach.FileName, 3) <> F14 And
-                                                Right(Attach.FileName, 3) <> F15 And
-                                                Right(Attach.FileName, 3) <> F16 And
-                                                Right(Attach.FileName, 3) <> F17) Then
+                    If Attach.Size >= Size And (Right(Attach.FileName, 3) <> RarEnding And
+                                                Right(Attach.FileName, 3) <> ZipEnding And
+                                                Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                Right(Attach.FileName, 3) <> GzEnding And
+                                                Right(Attach.FileName, 3) <> Bz2Ending And
+                                                Right(Attach.FileName, 3) <> XzEnding And
+                                                Right(Attach.FileName, 3) <> TarEnding And
+                                                Right(Attach.FileName, 3) <> CabEnding And
+                                                Right(Attach.FileName, 3) <> ArjEnding And
+                                                Right(Attach.FileName, 3) <> LzhEnding) Then
                         Dim AttachName As String = Path.GetFileName(Attach.FileName)
                         If Directory.GetFiles(TempDir, AttachName).Length > 0 Then AttachName = Path.GetFileNameWithoutExtension(AttachName) & " (" & i & ")" & Path.GetExtension(AttachName)
                         Attach.SaveAsFile(TempDir & AttachName)
@@ -1331,16 +1331,16 @@ Partial Public NotInheritable Class MailSeparator
                     For i As Integer = item.Attachments.Count To 1 Step -1
                         Dim Attach As Outlook.Attachment = item.Attachments(i)
 
-                        If Attach.Size >= Size And (Right(Attach.FileName, 3) <> F8 And
-                                                    Right(Attach.FileName, 3) <> F9 And
-                                                    Right(Attach.FileName, 3) <> F10 And
-                                                    Right(Attach.FileName, 3) <> F11 And
-                                                    Right(Attach.FileName, 3) <> F12 And
-                                                    Right(Attach.FileName, 3) <> F13 And
-                                                    Right(Attach.FileName, 3) <> F14 And
-                                                    Right(Attach.FileName, 3) <> F15 And
-                                                    Right(Attach.FileName, 3) <> F16 And
-                                                    Right(Attach.FileName, 3) <> F17) Then
+                        If Attach.Size >= Size And (Right(Attach.FileName, 3) <> RarEnding And
+                                                    Right(Attach.FileName, 3) <> ZipEnding And
+                                                    Right(Attach.FileName, 3) <> SevenZipEnding And
+                                                    Right(Attach.FileName, 3) <> GzEnding And
+                                                    Right(Attach.FileName, 3) <> Bz2Ending And
+                                                    Right(Attach.FileName, 3) <> XzEnding And
+                                                    Right(Attach.FileName, 3) <> TarEnding And
+                                                    Right(Attach.FileName, 3) <> CabEnding And
+                                                    Right(Attach.FileName, 3) <> ArjEnding And
+                                                    Right(Attach.FileName, 3) <> LzhEnding) Then
                             Attach.Delete()
                         End If
                     Next
