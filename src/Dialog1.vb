@@ -44,19 +44,19 @@ Public Class Dialog1
     End Sub
 
     Private Sub PackButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PackButton.Click
-        MailSeparator.Button1_Click()
+        MailSeparator.PackFolderWith7Zip()
     End Sub
 
     Private Sub PackRarButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PackRarButton.Click
-        MailSeparator.Button2_Click()
+        MailSeparator.PackFolderWithWinRar()
     End Sub
 
     Private Sub DeleteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteButton.Click
-        MailSeparator.Button3_Click()
+        MailSeparator.DeleteFolderAttachments()
     End Sub
 
     Private Sub CalendarButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CalendarButton.Click
-        MailSeparator.Button4_Click()
+        MailSeparator.DeleteCalendarDuplicates()
     End Sub
 
 End Class

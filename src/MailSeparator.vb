@@ -154,12 +154,12 @@ Partial Public NotInheritable Class MailSeparator
     Friend Shared RU As Long
 
     Private Sub MailSeparator_Startup() Handles Me.Startup
-        AddHandler Application.ItemSend, AddressOf Application_ItemSend1
-        AddHandler Application.ItemSend, AddressOf Application_ItemSend2
-        AddHandler Application.ItemSend, AddressOf Application_ItemSend3
-        AddHandler Application.ItemSend, AddressOf Application_ItemSend4
-        AddHandler Application.ItemSend, AddressOf Application_ItemSend5
-        AddHandler Application.ItemSend, AddressOf Application_ItemSend6
+        AddHandler Application.ItemSend, AddressOf PackEachAttachmentWith7Zip
+        AddHandler Application.ItemSend, AddressOf PackAllAttachmentsWith7Zip
+        AddHandler Application.ItemSend, AddressOf PackEachAttachmentWithWinRar
+        AddHandler Application.ItemSend, AddressOf PackAllAttachmentsWithWinRar
+        AddHandler Application.ItemSend, AddressOf RequestReceipts
+        AddHandler Application.ItemSend, AddressOf AddSignatureSubjectAndGreeting
         Explorer = Application.ActiveExplorer()
         AddHandler Explorer.SelectionChange, AddressOf explorer_SelectionChange
         Try
@@ -170,7 +170,7 @@ Partial Public NotInheritable Class MailSeparator
         End Try
     End Sub
 
-    Public Shared Sub Button1_Click()
+    Public Shared Sub PackFolderWith7Zip()
         Try
             Dim F As String
             Dim Num As Integer
@@ -344,7 +344,7 @@ Partial Public NotInheritable Class MailSeparator
         Beep()
     End Sub
 
-    Public Shared Sub Button2_Click()
+    Public Shared Sub PackFolderWithWinRar()
         Try
             Dim F As String
             Dim Num As Integer
@@ -519,7 +519,7 @@ Partial Public NotInheritable Class MailSeparator
         Beep()
     End Sub
 
-    Public Shared Sub Button3_Click()
+    Public Shared Sub DeleteFolderAttachments()
         Try
             Dim Num As Integer = 0
             Dim OL As Outlook.Application = CreateObject("Outlook.Application")
@@ -554,7 +554,7 @@ Partial Public NotInheritable Class MailSeparator
         End Try
     End Sub
 
-    Public Shared Sub Button4_Click()
+    Public Shared Sub DeleteCalendarDuplicates()
         Dim app As Outlook.Application = CreateObject("Outlook.Application")
 
         ' Get a reference to the calendar folder.
@@ -635,7 +635,7 @@ Partial Public NotInheritable Class MailSeparator
         End Try
     End Sub
 
-    Public Sub Application_ItemSend1(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
+    Public Sub PackEachAttachmentWith7Zip(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
         Try
 
             Dim F As String
@@ -837,7 +837,7 @@ Partial Public NotInheritable Class MailSeparator
         GC.WaitForPendingFinalizers()
     End Sub
 
-    Public Sub Application_ItemSend2(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
+    Public Sub PackAllAttachmentsWith7Zip(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
         Try
 
             Dim TempDir As String = "C:\7-zip mail\"
@@ -1000,7 +1000,7 @@ Partial Public NotInheritable Class MailSeparator
         GC.WaitForPendingFinalizers()
     End Sub
 
-    Public Sub Application_ItemSend3(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
+    Public Sub PackEachAttachmentWithWinRar(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
         Try
 
             Dim F As String
@@ -1199,7 +1199,7 @@ Partial Public NotInheritable Class MailSeparator
         GC.WaitForPendingFinalizers()
     End Sub
 
-    Public Sub Application_ItemSend4(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
+    Public Sub PackAllAttachmentsWithWinRar(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
         Try
             Dim TempDir As String = "C:\7-zip mail\"
             Dim WZ As String
@@ -1361,7 +1361,7 @@ Partial Public NotInheritable Class MailSeparator
         GC.WaitForPendingFinalizers()
     End Sub
 
-    Public Sub Application_ItemSend5(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
+    Public Sub RequestReceipts(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
         Try
             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\Req", False)
 
@@ -1374,7 +1374,7 @@ Partial Public NotInheritable Class MailSeparator
         End Try
     End Sub
 
-    Public Sub Application_ItemSend6(ByVal item As Object, ByRef cancel As Boolean)
+    Public Sub AddSignatureSubjectAndGreeting(ByVal item As Object, ByRef cancel As Boolean)
         Try
             Dim [As] As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\As", False)
             If [As] IsNot Nothing Then
