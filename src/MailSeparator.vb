@@ -217,16 +217,16 @@ Partial Public NotInheritable Class MailSeparator
                             If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
 
                             Dim psi As New ProcessStartInfo()
-                            Dim dsf As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".7z"
+                            Dim ArchivePath As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".7z"
                             psi.FileName = "C:\Program Files\7-Zip\7zG.exe"
 
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
+                                psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
+                                psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                             End If
 
                             psi.WindowStyle = ProcessWindowStyle.Normal
@@ -289,17 +289,17 @@ Partial Public NotInheritable Class MailSeparator
                             If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
 
                             Dim psi As New ProcessStartInfo()
-                            Dim dsf As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".7z"
+                            Dim ArchivePath As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".7z"
 
                             psi.FileName = "C:\Program Files\7-Zip\7zG.exe"
 
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
+                                psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
+                                psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                             End If
 
                             psi.WindowStyle = ProcessWindowStyle.Normal
@@ -393,17 +393,17 @@ Partial Public NotInheritable Class MailSeparator
 
                             Dim psi As New ProcessStartInfo()
 
-                            Dim dsf As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".rar"
+                            Dim ArchivePath As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".rar"
 
                             psi.FileName = "C:\Program Files\WinRAR\WinRAR.exe"
 
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
+                                psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
+                                psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
                             End If
 
                             psi.WindowStyle = ProcessWindowStyle.Normal
@@ -464,17 +464,17 @@ Partial Public NotInheritable Class MailSeparator
                             If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
 
                             Dim psi As New ProcessStartInfo()
-                            Dim dsf As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".rar"
+                            Dim ArchivePath As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".rar"
 
                             psi.FileName = "C:\Program Files\WinRAR\WinRAR.exe"
 
                             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                             If reg1 Is Nothing Then
-                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
+                                psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                             Else
                                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
+                                psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
                             End If
 
                             psi.WindowStyle = ProcessWindowStyle.Normal
@@ -701,16 +701,16 @@ Partial Public NotInheritable Class MailSeparator
                             formattedTime = Format(Now, dater)
                         End If
 
-                        Dim dsf As String = TempDir & AttachName & formattedTime & ".7z"
+                        Dim ArchivePath As String = TempDir & AttachName & formattedTime & ".7z"
                         psi.FileName = "C:\Program Files\7-Zip\7zG.exe"
 
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
+                            psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
+                            psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                         End If
 
                         psi.WindowStyle = ProcessWindowStyle.Normal
@@ -781,16 +781,16 @@ Partial Public NotInheritable Class MailSeparator
                         Else
                             formattedTime = Format(Now, dater)
                         End If
-                        Dim dsf As String = TempDir & AttachName & formattedTime & ".7z"
+                        Dim ArchivePath As String = TempDir & AttachName & formattedTime & ".7z"
                         psi.FileName = "C:\Program Files\7-Zip\7zG.exe"
 
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """"
+                            psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                            psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
+                            psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & AttachName & """ ""-p" & Replace(Password, """", "\""") & """"
                         End If
 
                         psi.WindowStyle = ProcessWindowStyle.Normal
@@ -841,7 +841,7 @@ Partial Public NotInheritable Class MailSeparator
         Try
 
             Dim TempDir As String = "C:\7-zip mail\"
-            Dim WZ As String
+            Dim SizeKb As String
             Dim Size As String
 
             Dim reg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\Winrar", False)
@@ -865,9 +865,9 @@ Partial Public NotInheritable Class MailSeparator
                 Return
             End If
 
-            WZ = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
+            SizeKb = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
 
-            Size = WZ * 1024
+            Size = SizeKb * 1024
 
             For Each fileName As String In Directory.GetFiles(TempDir)
                 File.Delete(fileName)
@@ -912,28 +912,26 @@ Partial Public NotInheritable Class MailSeparator
 
             Dim psi As New ProcessStartInfo()
 
-            Dim mounter As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Date", Nothing)
-            Dim forer As String
+            Dim DateFormat As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Date", Nothing)
+            Dim ArchiveName As String
 
-            If mounter <> "" Then
-                Dim sred As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing)
-                forer = sred & Format(Now, mounter)
+            If DateFormat <> "" Then
+                ArchiveName = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing) & Format(Now, DateFormat)
             Else
-                Dim pupa As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing)
-                forer = pupa
+                ArchiveName = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing)
             End If
 
-            Dim dsf As String = TempDir & forer & ".7z"
+            Dim ArchivePath As String = TempDir & ArchiveName & ".7z"
 
             psi.FileName = "C:\Program Files\7-Zip\7zG.exe"
 
             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
             If reg1 Is Nothing Then
-                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & "*"""
+                psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & "*"""
             Else
                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                psi.Arguments = "a -ssw -mx9 """ & dsf & """ """ & TempDir & "*"" ""-p" & Replace(Password, """", "\""") & """"
+                psi.Arguments = "a -ssw -mx9 """ & ArchivePath & """ """ & TempDir & "*"" ""-p" & Replace(Password, """", "\""") & """"
             End If
 
             psi.WindowStyle = ProcessWindowStyle.Normal
@@ -1038,9 +1036,9 @@ Partial Public NotInheritable Class MailSeparator
                 File.Delete(fileName)
             Next
 
-            Dim WZ As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
+            Dim SizeKb As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
 
-            Dim Size As String = WZ * 1024
+            Dim Size As String = SizeKb * 1024
 
             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\rar", False)
 
@@ -1065,17 +1063,17 @@ Partial Public NotInheritable Class MailSeparator
                         Else
                             formattedTime = Format(Now, dater)
                         End If
-                        Dim dsf As String = TempDir & AttachName & formattedTime & ".rar"
+                        Dim ArchivePath As String = TempDir & AttachName & formattedTime & ".rar"
 
                         psi.FileName = "C:\Program Files\WinRAR\WinRAR.exe"
 
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
+                            psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
+                            psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & (AttachName & """ ""-hp" & Replace(Password, """", "\""") & """")
                         End If
 
                         psi.WindowStyle = ProcessWindowStyle.Normal
@@ -1144,17 +1142,17 @@ Partial Public NotInheritable Class MailSeparator
                             formattedTime = Format(Now, dater)
                         End If
 
-                        Dim dsf As String = TempDir & AttachName & formattedTime & ".rar"
+                        Dim ArchivePath As String = TempDir & AttachName & formattedTime & ".rar"
 
                         psi.FileName = "C:\Program Files\WinRAR\WinRAR.exe"
 
                         Dim reg2 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
                         If reg2 Is Nothing Then
-                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """"
+                            psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & AttachName & """"
                         Else
                             Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                            psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & AttachName & """ ""-hp" & Replace(Password, """", "\""") & """"
+                            psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & AttachName & """ ""-hp" & Replace(Password, """", "\""") & """"
                         End If
 
                         psi.WindowStyle = ProcessWindowStyle.Normal
@@ -1202,10 +1200,10 @@ Partial Public NotInheritable Class MailSeparator
     Public Sub PackAllAttachmentsWithWinRar(ByVal item As Outlook.MailItem, ByRef cancel As Boolean)
         Try
             Dim TempDir As String = "C:\7-zip mail\"
-            Dim WZ As String
-            Dim sz As String
+            Dim SizeKb As String
+            Dim DateFormat As String
             Dim Size As String
-            Dim Saver As String
+            Dim ArchiveName As String
 
             Dim reg As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\Winrar", False)
             If reg IsNot Nothing Then
@@ -1230,9 +1228,9 @@ Partial Public NotInheritable Class MailSeparator
                 Return
             End If
 
-            WZ = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
+            SizeKb = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
 
-            Size = WZ * 1024
+            Size = SizeKb * 1024
 
             For Each fileName As String In Directory.GetFiles(TempDir)
                 File.Delete(fileName)
@@ -1275,27 +1273,27 @@ Partial Public NotInheritable Class MailSeparator
             If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
 
             Dim psi As New ProcessStartInfo()
-            sz = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Date", Nothing)
+            DateFormat = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Date", Nothing)
 
-            If sz <> "" Then
-                Saver = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing)
+            If DateFormat <> "" Then
+                ArchiveName = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing)
 
-                Saver = Saver & Format(Now, sz)
+                ArchiveName = ArchiveName & Format(Now, DateFormat)
             Else
-                Saver = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing)
+                ArchiveName = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Name", Nothing)
             End If
 
-            Dim dsf As String = TempDir & Saver & ".rar"
+            Dim ArchivePath As String = TempDir & ArchiveName & ".rar"
 
             psi.FileName = "C:\Program Files\WinRAR\WinRAR.exe"
 
             Dim reg1 As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", False)
 
             If reg1 Is Nothing Then
-                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & "*"""
+                psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & "*"""
             Else
                 Dim Password As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Pwd", Nothing)
-                psi.Arguments = "a -s -ep1 -df -m5 """ & dsf & """ """ & TempDir & "*"" ""-hp" & Replace(Password, """", "\""") & """"
+                psi.Arguments = "a -s -ep1 -df -m5 """ & ArchivePath & """ """ & TempDir & "*"" ""-hp" & Replace(Password, """", "\""") & """"
             End If
 
             psi.WindowStyle = ProcessWindowStyle.Normal
