@@ -33,7 +33,7 @@ Public NotInheritable Class AboutBox1
         Me.Close()
     End Sub
 
-    Private Sub LogoPictureBox_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LogoPictureBox.Click
+    Private Sub LogoPictureBox_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LogoPictureBox.Click
         Process.Start("http://www.product-site.example")
     End Sub
 
