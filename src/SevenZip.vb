@@ -50,9 +50,6 @@ Public Class SevenZip
 
             Else
 
-                Dim RegKey As RegistryKey
-                RegKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Outlook", True)
-                If RegKey IsNot Nothing Then RegKey.Close()
                 ' DeleteSubKey throws when the key is already gone. The empty Catch swallows that,
                 ' and the button keeps its clicked state.
                 My.Computer.Registry.CurrentUser.DeleteSubKey("SOFTWARE\7-Zip\Outlook")
@@ -72,9 +69,6 @@ Public Class SevenZip
 
             Else
 
-                Dim RegKey As RegistryKey
-                RegKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\7-Zip\Options\PSW", True)
-                If RegKey IsNot Nothing Then RegKey.Close()
                 My.Computer.Registry.CurrentUser.DeleteSubKey("SOFTWARE\7-Zip\Options\PSW")
 
             End If
