@@ -214,7 +214,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim AttachName As String = Path.GetFileName(Attach.FileName)
                             Attach.SaveAsFile(TempDir & AttachName)
 
-                            If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+                            If Directory.GetFiles(TempDir).Length = 0 Then Return
 
                             Dim psi As New ProcessStartInfo()
                             Dim ArchivePath As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".7z"
@@ -265,7 +265,7 @@ Partial Public NotInheritable Class MailSeparator
                     Next
                 Else
 
-                    For j As Object = objSubItem.Attachments.Count To 1 Step -1
+                    For j As Integer = objSubItem.Attachments.Count To 1 Step -1
                         Dim Attach As Outlook.Attachment = objSubItem.Attachments(j)
 
                         Dim Size As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
@@ -286,7 +286,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim AttachName As String = Path.GetFileName(Attach.FileName)
                             Attach.SaveAsFile(TempDir & AttachName)
 
-                            If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+                            If Directory.GetFiles(TempDir).Length = 0 Then Return
 
                             Dim psi As New ProcessStartInfo()
                             Dim ArchivePath As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".7z"
@@ -389,7 +389,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim AttachName As String = Path.GetFileName(Attach.FileName)
                             Attach.SaveAsFile(TempDir & AttachName)
 
-                            If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+                            If Directory.GetFiles(TempDir).Length = 0 Then Return
 
                             Dim psi As New ProcessStartInfo()
 
@@ -440,7 +440,7 @@ Partial Public NotInheritable Class MailSeparator
                     Next
                 Else
 
-                    For j As Object = objSubItem.Attachments.Count To 1 Step -1
+                    For j As Integer = objSubItem.Attachments.Count To 1 Step -1
                         Dim Attach As Outlook.Attachment = objSubItem.Attachments(j)
 
                         Dim Size As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Size", Nothing)
@@ -461,7 +461,7 @@ Partial Public NotInheritable Class MailSeparator
                             Dim AttachName As String = Path.GetFileName(Attach.FileName)
                             Attach.SaveAsFile(TempDir & AttachName)
 
-                            If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+                            If Directory.GetFiles(TempDir).Length = 0 Then Return
 
                             Dim psi As New ProcessStartInfo()
                             Dim ArchivePath As String = TempDir & AttachName & Format(objSubItem.ReceivedTime, "_dd.MM.yyyy") & ".rar"
@@ -688,7 +688,7 @@ Partial Public NotInheritable Class MailSeparator
                         Dim AttachName As String = Path.GetFileName(Attach.FileName)
                         Attach.SaveAsFile(TempDir & AttachName)
 
-                        If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+                        If Directory.GetFiles(TempDir).Length = 0 Then Return
 
                         Dim psi As New ProcessStartInfo()
 
@@ -771,7 +771,7 @@ Partial Public NotInheritable Class MailSeparator
                         Dim AttachName As String = Path.GetFileName(Attach.FileName)
                         Attach.SaveAsFile(TempDir & AttachName)
 
-                        If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+                        If Directory.GetFiles(TempDir).Length = 0 Then Return
 
                         Dim psi As New ProcessStartInfo()
                         Dim dater As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Date", Nothing)
@@ -908,7 +908,7 @@ Partial Public NotInheritable Class MailSeparator
 
             End If
 
-            If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+            If Directory.GetFiles(TempDir).Length = 0 Then Return
 
             Dim psi As New ProcessStartInfo()
 
@@ -1051,7 +1051,7 @@ Partial Public NotInheritable Class MailSeparator
                         Dim AttachName As String = Path.GetFileName(Attach.FileName)
                         Attach.SaveAsFile(TempDir & AttachName)
 
-                        If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+                        If Directory.GetFiles(TempDir).Length = 0 Then Return
 
                         Dim psi As New ProcessStartInfo()
 
@@ -1270,7 +1270,7 @@ Partial Public NotInheritable Class MailSeparator
                 Next
             End If
 
-            If (Directory.GetFiles(TempDir).Length = 0) = True Then Return
+            If Directory.GetFiles(TempDir).Length = 0 Then Return
 
             Dim psi As New ProcessStartInfo()
             DateFormat = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\7-Zip\Options", "Date", Nothing)
