@@ -1,7 +1,6 @@
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Tools.Ribbon
-Imports Microsoft.Win32
 Imports System.Management
 
 
